@@ -1,4 +1,4 @@
-<%@ Page Language="VB" AutoEventWireup="false" CodeBehind="tManagedb.aspx.vb" Inherits="ASP.demo_tmanagedb_aspx" %>
+<%@ Page Language="VB" AutoEventWireup="false" CodeBehind="tManagedb.aspx.vb" Inherits="ASP.demo_tmanagedb_aspx" ClassName="tManagedb" %>
 
 <html xmlns="http://www.w3.org/1999/xhtml" >
 <head>

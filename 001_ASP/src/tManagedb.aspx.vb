@@ -4,7 +4,7 @@ Imports System.Web.UI.WebControls
 Imports System.Web.UI.HtmlControls
 
 Namespace ASP
-Partial Class demo_tmanagedb_aspx
+Public Partial Class demo_tmanagedb_aspx
       Inherits System.Web.UI.Page
       Implements System.Web.SessionState.IRequiresSessionState
 
