@@ -32,18 +32,18 @@ Public Class AccessDataSource
 
     Private Class SelectingView
         Inherits SqlDataSourceView
-        Private Selecting As Boolean
+        Private InSelect As Boolean
 
         Public Sub New(ByVal owner As SqlDataSource, ByVal name As String, ByVal context As HttpContext)
             MyBase.New(owner, name, context)
         End Sub
 
         Protected Overrides Function ExecuteSelect(ByVal arguments As DataSourceSelectArguments) As Collections.IEnumerable
-            Selecting = True
+            InSelect = True
             Try
                 Return MyBase.ExecuteSelect(arguments)
             Finally
-                Selecting = False
+                InSelect = False
             End Try
         End Function
 
@@ -58,7 +58,7 @@ Public Class AccessDataSource
         End Sub
 
         Protected Overrides Sub OnDataSourceViewChanged(ByVal e As EventArgs)
-            If Not Selecting Then MyBase.OnDataSourceViewChanged(e)
+            If Not InSelect Then MyBase.OnDataSourceViewChanged(e)
         End Sub
     End Class
 
