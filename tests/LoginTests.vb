@@ -9,12 +9,13 @@ Public Class LoginTests
     End Sub
 
     <Fact>
-    Public Sub LogInRefusesBlankOrWrongEntriesAndTakesTheRightOnes()
+    Public Sub LogInChecksTheTrimmedNameAndPassword()
         Dim browser As New Browser()
         browser.Open("tManagedb.aspx")
         Assert.Contains("用户名和密码不能为空", browser.Post("txtID", "", "txtName", "", "btnSubmit", "登录"))
+        Assert.Contains("用户名和密码不能为空", browser.Post("txtID", "   ", "txtName", "x", "btnSubmit", "登录"))
         Assert.Contains("对不起！您输入的用户名或密码不正确", browser.Post("txtID", "user01", "txtName", "www.demo-vendor", "btnSubmit", "登录"))
-        browser.Post("txtID", "user01", "txtName", "www.demo-vendor.example", "btnSubmit", "登录")
+        browser.Post("txtID", "  user01 ", "txtName", "www.demo-vendor.example ", "btnSubmit", "登录")
         Assert.EndsWith("/demo/tAddRecord.aspx", browser.Url)
     End Sub
 

@@ -26,18 +26,14 @@ Public Partial Class demo_tmanagedb_aspx
     Dim strID As String
     Dim strName As String
    
-    ' Runs before trimming, so whitespace-only input passes this check and then fails the match
-    ' below.
-    If txtID.Text = "" Or txtName.Text = "" Then
+    strID = Trim(txtID.Text)
+    strName = Trim(txtName.Text)
+    If strID = "" Or strName = "" Then
           lblMessage.Text = "用户名和密码不能为空"
           Exit Sub
     End If '模拟登录验证功能
 
-    strID = Trim(txtID.Text)
-    strName = Trim(txtName.Text)
-    ' Compares the untrimmed text, so input with leading or trailing spaces fails here, even
-    ' though the trimmed copies are what get stored.
-    If    txtID.Text = "user01" And txtName.Text = "www.demo-vendor.example" Then
+    If    strID = "user01" And strName = "www.demo-vendor.example" Then
     Session("UserName") = strID
     Session("Passport") = strName
     '您可以验证用户登录并转向到会员页面
