@@ -9,7 +9,6 @@
 ' makes the DetailsView bind a second table inside the first binding, which then fails ("Column
 ' 'xlhID' does not belong to table DefaultView"). The select reads the new values already, so that
 ' event is not raised while it runs.
-Imports Mono.Data.Sqlite
 
 Namespace Global.System.Web.UI.WebControls
 Public Class AccessDataSource

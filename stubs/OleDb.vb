@@ -2,7 +2,6 @@
 ' calls, on SQLite (Mono.Data.Sqlite) in the file that the connection string's data source names.
 ' "?" parameters are bound by position, as OleDb binds them, and the SQL's Now() is an SQLite
 ' function giving the local time.
-Imports Mono.Data.Sqlite
 
 Namespace Global.System.Data.OleDb
 Public Class OleDbConnection

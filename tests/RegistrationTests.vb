@@ -1,6 +1,3 @@
-Imports System.IO
-Imports System.Text
-
 Public Class RegistrationTests
     ' The 138 bytes that the client software sends, as Page_Load reads them: the machine code in the
     ' even bytes from 8 and the serial in the even bytes from 50; the company in the odd bytes from 7,
