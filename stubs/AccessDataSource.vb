@@ -1,14 +1,11 @@
 ' Stand-in for ASP.NET's AccessDataSource, which Mono leaves unimplemented: the same control as a
 ' SqlDataSource on SQLite (Mono.Data.Sqlite), whose database is the file that DataFile names,
 ' resolved against the page's folder as Access resolves it.
-' Two differences of Mono's controls are met here. Mono's GridView binds again after a row is
-' selected, where ASP.NET's shows the rows that it kept: the view keeps its FilterExpression in its
-' view state, so that the grid still shows, and selects from, the rows that were shown. And Mono's
-' DetailsView keeps the columns of the first table that it binds in a request: when a select finds
-' its parameters changed (GridView1 rebound with another SelectedValue), the view's changed event
-' makes the DetailsView bind a second table inside the first binding, which then fails ("Column
-' 'xlhID' does not belong to table DefaultView"). The select reads the new values already, so that
-' event is not raised while it runs.
+' One difference of Mono's controls is met here. Mono's DetailsView keeps the columns of the first
+' table that it binds in a request: when a select finds its parameters changed (GridView1 rebound
+' with another SelectedValue), the view's changed event makes the DetailsView bind a second table
+' inside the first binding, which then fails ("Column 'xlhID' does not belong to table
+' DefaultView"). The select reads the new values already, so that event is not raised while it runs.
 
 Namespace Global.System.Web.UI.WebControls
 Public Class AccessDataSource
@@ -45,16 +42,6 @@ Public Class AccessDataSource
                 InSelect = False
             End Try
         End Function
-
-        Protected Overrides Function SaveViewState() As Object
-            Return New Pair(MyBase.SaveViewState(), FilterExpression)
-        End Function
-
-        Protected Overrides Sub LoadViewState(ByVal savedState As Object)
-            Dim state As Pair = savedState
-            MyBase.LoadViewState(state.First)
-            FilterExpression = state.Second
-        End Sub
 
         Protected Overrides Sub OnDataSourceViewChanged(ByVal e As EventArgs)
             If Not InSelect Then MyBase.OnDataSourceViewChanged(e)

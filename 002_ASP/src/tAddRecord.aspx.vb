@@ -26,6 +26,10 @@ Public Class demo_taddrecord_aspx
         If Session("UserName") <> "user01" Then
             Response.Redirect("tManagedb.aspx")
         End If
+        ' The data source keeps no filter across postbacks: set it again while the box is ticked.
+        If CheckRegBox.Checked Then
+            AccessDataSource1.FilterExpression = "CISHU>0"
+        End If
     End Sub
 
     Sub CustomerDetail_ItemInserted(ByVal sender As Object, ByVal e As DetailsViewInsertedEventArgs)
@@ -106,6 +110,8 @@ Public Class demo_taddrecord_aspx
             ' shows.
             AccessDataSource1.FilterExpression = "CISHU>=0"
         End If
+        ' Page_Load has set the filter already, so the grid is bound again here.
+        GridView1.DataBind()
     End Sub
 
     Sub IDGridView_RowDataBound(ByVal sender As Object, ByVal e As GridViewRowEventArgs)
