@@ -119,10 +119,11 @@ Public Class demo_taddrecord_aspx
         Dim YUEFEN As Integer
         If e.Row.RowType = DataControlRowType.DataRow Then
             ' If either YUEFEN or RIQI0 is DBNull, the row keeps its default colour, even when
-            ' CISHU > 0. Because Or does not short-circuit, both lookups always run.
+            ' CISHU > 0. Because Or does not short-circuit, both lookups always run. A null CISHU
+            ' leaves the row unmarked as registered.
             If Not (DataBinder.Eval(e.Row.DataItem, "YUEFEN").Equals(DBNull.Value) Or DataBinder.Eval(e.Row.DataItem, "RIQI0").Equals(DBNull.Value)) Then
                 YUEFEN = 0
-                If DataBinder.Eval(e.Row.DataItem, "CISHU") > 0 Then
+                If Not DataBinder.Eval(e.Row.DataItem, "CISHU").Equals(DBNull.Value) AndAlso DataBinder.Eval(e.Row.DataItem, "CISHU") > 0 Then
                     ' Red is set after pink, so when a registered row is also past its limit, the
                     ' expired colour is the one shown.
                     e.Row.BackColor = Drawing.Color.LightPink
