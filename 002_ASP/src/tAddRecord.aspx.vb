@@ -105,10 +105,8 @@ Public Class demo_taddrecord_aspx
         If CheckRegBox.Checked = True Then
             AccessDataSource1.FilterExpression = "CISHU>0"
         Else
-            ' Comparisons with DBNull are false, so rows with a null or negative CISHU are hidden
-            ' in both states. Before either box is first changed, no filter is set and every row
-            ' shows.
-            AccessDataSource1.FilterExpression = "CISHU>=0"
+            ' No filter, so every row shows, also those with a null or negative CISHU.
+            AccessDataSource1.FilterExpression = ""
         End If
         ' Page_Load has set the filter already, so the grid is bound again here.
         GridView1.DataBind()
