@@ -115,8 +115,6 @@ Public Class demo_testreg_aspx
             If outSerial = "" Or outMachineCode = "" Then
                 rbuff(27) = rbuff(33) + 1
             Else
-                Dim mBuffOut(512) As Byte
-                Dim firstBuff(50) As Byte
 
                 iTmp = "示例试用-软件注册成功通知"
                 corpo = "软件序列号：　　　" & outSerial & vbLf & "用户机器号：　　　" & outMachineCode & vbLf & _
