@@ -24,23 +24,21 @@ Public Class demo_testreg_aspx
         End If
     End Sub
 
-    Sub mailReport(ByVal topic As String, ByVal task As String)
-        Dim mailserver As String = ".example"
-        Dim argFrom As String = "support"
-        Dim argTo As String = "examplesoft"
-        Dim FromMail As String
+    Sub mailReport(ByVal subject As String, ByVal body As String)
+        Dim domainSuffix As String = ".example"
+        Dim fromUser As String = "support"
+        Dim company As String = "examplesoft"
+        Dim smtpHost As String
         Dim ToMail As String
-        Dim MailFrom As String = argFrom & "@" & argTo & mailserver
-        ToMail = argTo & "@" & argTo & mailserver
+        Dim MailFrom As String = fromUser & "@" & company & domainSuffix
+        ToMail = company & "@" & company & domainSuffix
         Dim oMail As MailMessage = New MailMessage(MailFrom, ToMail)
-        oMail.Subject = topic
-        oMail.Body = task
-        FromMail = "mail." & argTo & mailserver
-        Dim objSmtp As SmtpClient = New SmtpClient(FromMail)
+        oMail.Subject = subject
+        oMail.Body = body
+        smtpHost = "mail." & company & domainSuffix
+        Dim objSmtp As SmtpClient = New SmtpClient(smtpHost)
         objSmtp.UseDefaultCredentials = False
-        FromMail = "<SMTP_PASSWORD>"
-        Dim Cre As New System.Net.NetworkCredential(MailFrom, FromMail)
-        objSmtp.Credentials = Cre
+        objSmtp.Credentials = New System.Net.NetworkCredential(MailFrom, "<SMTP_PASSWORD>")
         objSmtp.Send(oMail)
     End Sub
 
