@@ -53,21 +53,21 @@ Public Class demo_testreg_aspx
         Dim myCommand As OleDbCommand
         Dim myReader As OleDbDataReader
 
-        Dim buff0 As Integer
+        Dim i As Integer
         Dim rbuff(200) As Byte
 
         Dim myDBpath As String
 
-        For buff0 = 0 To 100
-            rbuff(buff0) = buff0
+        For i = 0 To 100
+            rbuff(i) = i
         Next
         Dim iTmp As String = Request("001")
 
         Dim outSerial As String
-        Dim inSerial(50) As Byte
-        Dim inMachine(50) As Byte
-        Dim buffTmp(50) As Byte
-        Dim corpo As String
+        Dim oddBytes(50) As Byte
+        Dim evenBytes(50) As Byte
+        Dim osVersion(50) As Byte
+        Dim report As String
         Dim outComp As String
         Dim outMachineCode As String
 
@@ -81,22 +81,22 @@ Public Class demo_testreg_aspx
 
             rbuff = Convert.FromBase64String(iTmp)
 
-            For buff0 = 0 To 50
-                inMachine(buff0) = rbuff(buff0 * 2 + 8)
-                inSerial(buff0) = rbuff(buff0 * 2 + 7)
+            For i = 0 To 50
+                evenBytes(i) = rbuff(i * 2 + 8)
+                oddBytes(i) = rbuff(i * 2 + 7)
             Next
-            For buff0 = 0 To 3
-                buffTmp(buff0) = rbuff(buff0 + 120)
+            For i = 0 To 3
+                osVersion(i) = rbuff(i + 120)
             Next
 
-            outSerial = System.Text.Encoding.ASCII.GetString(inMachine, 21, 29)
-            outMachineCode = System.Text.Encoding.ASCII.GetString(inMachine, 0, 10)
-            outComp = System.Text.Encoding.Default.GetString(inSerial, 0, rbuff(126))
-            cust = System.Text.Encoding.ASCII.GetString(inSerial, 40, 10)
+            outSerial = System.Text.Encoding.ASCII.GetString(evenBytes, 21, 29)
+            outMachineCode = System.Text.Encoding.ASCII.GetString(evenBytes, 0, 10)
+            outComp = System.Text.Encoding.Default.GetString(oddBytes, 0, rbuff(126))
+            cust = System.Text.Encoding.ASCII.GetString(oddBytes, 40, 10)
 
             Randomize()
-            For buff0 = 0 To 39
-                rbuff(buff0 * 2 + 7) = Int(200 * Rnd + 1)
+            For i = 0 To 39
+                rbuff(i * 2 + 7) = Int(200 * Rnd + 1)
             Next
 
             rbuff(33) = Int(8 * Rnd())
@@ -115,10 +115,10 @@ Public Class demo_testreg_aspx
             Else
 
                 iTmp = "示例试用-软件注册成功通知"
-                corpo = "软件序列号：　　　" & outSerial & vbLf & "用户机器号：　　　" & outMachineCode & vbLf & _
+                report = "软件序列号：　　　" & outSerial & vbLf & "用户机器号：　　　" & outMachineCode & vbLf & _
                 "用户单位名称：　　" & outComp & vbLf & _
                 "客户机 IP 地址：　" & Request.UserHostAddress & vbLf & _
-                "客户机操作系统：　" & Chr(buffTmp(0)) & " " & buffTmp(1).ToString & " " & buffTmp(2).ToString & " " & (buffTmp(3) - 1).ToString & vbLf & _
+                "客户机操作系统：　" & Chr(osVersion(0)) & " " & osVersion(1).ToString & " " & osVersion(2).ToString & " " & (osVersion(3) - 1).ToString & vbLf & _
                 "本次软件注册时间：" & Now() & vbLf
 
                 myDBpath = "App_Data/dbdemo.mdb"
@@ -143,14 +143,14 @@ Public Class demo_testreg_aspx
                     rbuff(47) = rbuff(33) + 0
                     If cust = "6666666666" Then
                         outSerial = myReader("SERIAL")
-                        For buff0 = 0 To 28
-                            rbuff(buff0 * 2 + 8) = Asc(outSerial(buff0))
+                        For i = 0 To 28
+                            rbuff(i * 2 + 8) = Asc(outSerial(i))
                         Next
                         rbuff(27) = rbuff(33) + 0
                     Else
                         rbuff(3) = (myReader("CISHU") \ 256)
                         rbuff(68) = myReader("CISHU") Mod 256
-                        corpo = corpo & "软件已注册次数：　" & (myReader("CISHU") + 1).ToString & vbLf
+                        report = report & "软件已注册次数：　" & (myReader("CISHU") + 1).ToString & vbLf
                         If myReader("CISHU") > 0 And myReader("JIQIHAO").ToString <> outMachineCode Then
                             rbuff(27) = rbuff(33) + 4
                         Else
@@ -189,7 +189,7 @@ Update_Serial:
                     GoTo Exit_Normally
                 End If
                 myConnection.Close()
-                mailReport(iTmp, corpo)
+                mailReport(iTmp, report)
             End If
 
         End If
