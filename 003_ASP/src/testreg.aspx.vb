@@ -61,7 +61,7 @@ Public Class demo_testreg_aspx
         For i = 0 To 100
             rbuff(i) = i
         Next
-        Dim iTmp As String = Request("001")
+        Dim encodedRequest As String = Request("001")
 
         Dim outSerial As String
         Dim oddBytes(50) As Byte
@@ -71,15 +71,15 @@ Public Class demo_testreg_aspx
         Dim outComp As String
         Dim outMachineCode As String
 
-        If iTmp = "" Then
+        If encodedRequest = "" Then
 
-        ElseIf iTmp.Length < 2 * 69 Then
+        ElseIf encodedRequest.Length < 2 * 69 Then
 
-        ElseIf iTmp.Length Mod 4 Then
+        ElseIf encodedRequest.Length Mod 4 Then
 
         Else
 
-            rbuff = Convert.FromBase64String(iTmp)
+            rbuff = Convert.FromBase64String(encodedRequest)
 
             For i = 0 To 50
                 evenBytes(i) = rbuff(i * 2 + 8)
@@ -114,7 +114,6 @@ Public Class demo_testreg_aspx
                 rbuff(27) = rbuff(33) + 1
             Else
 
-                iTmp = "示例试用-软件注册成功通知"
                 report = "软件序列号：　　　" & outSerial & vbLf & "用户机器号：　　　" & outMachineCode & vbLf & _
                 "用户单位名称：　　" & outComp & vbLf & _
                 "客户机 IP 地址：　" & Request.UserHostAddress & vbLf & _
@@ -189,7 +188,7 @@ Update_Serial:
                     GoTo Exit_Normally
                 End If
                 myConnection.Close()
-                mailReport(iTmp, report)
+                mailReport("示例试用-软件注册成功通知", report)
             End If
 
         End If
