@@ -114,13 +114,13 @@ Public Class demo_taddrecord_aspx
 
     Sub IDGridView_RowDataBound(ByVal sender As Object, ByVal e As GridViewRowEventArgs)
         Dim myTimespan As System.TimeSpan
-        Dim YUEFEN As Integer
+        Dim daysLeft As Integer
         If e.Row.RowType = DataControlRowType.DataRow Then
             ' If either YUEFEN or RIQI0 is DBNull, the row keeps its default colour, even when
             ' CISHU > 0. Because Or does not short-circuit, both lookups always run. A null CISHU
             ' leaves the row unmarked as registered.
             If Not (DataBinder.Eval(e.Row.DataItem, "YUEFEN").Equals(DBNull.Value) Or DataBinder.Eval(e.Row.DataItem, "RIQI0").Equals(DBNull.Value)) Then
-                YUEFEN = 0
+                daysLeft = 0
                 If Not DataBinder.Eval(e.Row.DataItem, "CISHU").Equals(DBNull.Value) AndAlso DataBinder.Eval(e.Row.DataItem, "CISHU") > 0 Then
                     ' Red is set after pink, so when a registered row is also past its limit, the
                     ' expired colour is the one shown.
@@ -131,8 +131,8 @@ Public Class demo_taddrecord_aspx
                 ' TimeSpan.Days drops the part-day, so a row only turns red once a whole day past
                 ' the limit has passed.
                 myTimespan = Now - CDate(DataBinder.Eval(e.Row.DataItem, "RIQI0"))
-                YUEFEN = (DataBinder.Eval(e.Row.DataItem, "YUEFEN") * 31) - (myTimespan.Days)
-                If YUEFEN < 0 Then
+                daysLeft = (DataBinder.Eval(e.Row.DataItem, "YUEFEN") * 31) - (myTimespan.Days)
+                If daysLeft < 0 Then
                     e.Row.BackColor = Drawing.Color.Red
                 End If
             End If
