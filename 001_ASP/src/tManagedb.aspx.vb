@@ -24,18 +24,18 @@ Public Partial Class demo_tmanagedb_aspx
     Sub btnSubmit_Click(Sender As Object, E As EventArgs)
  
     Dim strID As String
-    Dim strName As String
+    Dim strPassword As String
    
     strID = Trim(txtID.Text)
-    strName = Trim(txtName.Text)
-    If strID = "" Or strName = "" Then
+    strPassword = Trim(txtName.Text)
+    If strID = "" Or strPassword = "" Then
           lblMessage.Text = "用户名和密码不能为空"
           Exit Sub
     End If '模拟登录验证功能
 
-    If    strID = "user01" And strName = "www.demo-vendor.example" Then
+    If    strID = "user01" And strPassword = "www.demo-vendor.example" Then
     Session("UserName") = strID
-    Session("Passport") = strName
+    Session("Passport") = strPassword
     '您可以验证用户登录并转向到会员页面
     Response.Redirect ("tAddRecord.aspx")
 
