@@ -113,7 +113,6 @@ Public Class demo_testreg_aspx
             If outSerial = "" Or outMachineCode = "" Then
                 rbuff(27) = rbuff(33) + 1
             Else
-
                 report = "软件序列号：　　　" & outSerial & vbLf & "用户机器号：　　　" & outMachineCode & vbLf & _
                 "用户单位名称：　　" & outComp & vbLf & _
                 "客户机 IP 地址：　" & Request.UserHostAddress & vbLf & _
